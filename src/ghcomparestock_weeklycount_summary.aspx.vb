@@ -828,6 +828,8 @@ Public Class Inventory_Stock
                 context.Response.ContentEncoding = System.Text.Encoding.GetEncoding("utf-8")
                 context.Response.AppendHeader("Content-Disposition", "attachment; filename=" & taISO & ".xls")
                 CreateOrExportDataCompareStockReport(stockCardColumnList, compareSTCTReportList, langId, selectedInvID, dateFrom, dateTo, stockStartDate, stockEndDate, displayShortReport, True, context)
+                ' what was written is sent; the page that Mono's host may still render after End is not
+                context.Response.SuppressContent = True
                 context.Response.End()
 
             Catch ex As Exception
@@ -842,6 +844,8 @@ Public Class Inventory_Stock
             context.Response.ContentEncoding = System.Text.Encoding.GetEncoding("utf-8")
             context.Response.AppendHeader("Content-Disposition", "attachment; filename=" & taISO & ".xls")
             context.Response.Write(errorInfo.ToString)
+            context.Response.Flush()
+            context.Response.SuppressContent = True
             context.Response.End()
 
 
