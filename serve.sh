@@ -8,7 +8,7 @@ ROOT=$PWD
 RUN=/tmp/ghcompare-site
 mkdir -p $RUN
 
-mariadb-admin ping --silent 2>/dev/null || service mariadb start >/dev/null
+mariadb-admin ping --silent >/dev/null 2>&1 || service mariadb start >/dev/null
 mariadb -e "DROP DATABASE IF EXISTS pos; CREATE DATABASE pos CHARACTER SET utf8mb4;
   CREATE USER IF NOT EXISTS 'pos'@'localhost' IDENTIFIED BY 'pos'; GRANT ALL ON pos.* TO 'pos'@'localhost';"
 cat src/schema.sql "$@" | mariadb --default-character-set=utf8mb4 pos
@@ -39,4 +39,8 @@ http {
 }
 CONF
 nginx -c $RUN/nginx.conf
+for i in $(seq 60); do
+  [ "$(curl -s -o /dev/null -w '%{http_code}' http://127.0.0.1:8080/Web.config)" != 502 ] && break
+  sleep 1
+done
 echo "serving http://127.0.0.1:8080/ghcomparestock_weeklycount_summary.aspx"
