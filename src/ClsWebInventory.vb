@@ -1,4 +1,5 @@
 Imports POSMySQL.POSControl
+Imports POSMySQL.GlobalFunctions
 Imports pRoMiSeLanguage
 
 Namespace ClsWebInventory
@@ -71,19 +72,17 @@ Namespace ClsWebInventory
         Public Class DropDownListDate
             ' The last yearCount years; Text in the language (Buddhist era in Thai)
             Public Shared Function Year(langID As Integer, yearCount As Integer) As List(Of DropDownListDate_Data)
-                Dim culture As CultureInfo = LangCulture(langID)
                 Dim listDate As New List(Of DropDownListDate_Data)
                 For y As Integer = Now.Year - yearCount + 1 To Now.Year
-                    listDate.Add(New DropDownListDate_Data With {.Text = New Date(y, 1, 1).ToString("yyyy", culture), .Value = y})
+                    listDate.Add(New DropDownListDate_Data With {.Text = New MyDateTime().FormatDateTime(New Date(y, 1, 1), "yyyy", langID, Nothing), .Value = y})
                 Next
                 Return listDate
             End Function
 
             Public Shared Function Month(langID As Integer) As List(Of DropDownListDate_Data)
-                Dim culture As CultureInfo = LangCulture(langID)
                 Dim listDate As New List(Of DropDownListDate_Data)
                 For m As Integer = 1 To 12
-                    listDate.Add(New DropDownListDate_Data With {.Text = culture.DateTimeFormat.GetMonthName(m), .Value = m})
+                    listDate.Add(New DropDownListDate_Data With {.Text = New MyDateTime().FormatDateTime(New Date(2000, m, 1), "MMMM", langID, Nothing), .Value = m})
                 Next
                 Return listDate
             End Function
@@ -94,12 +93,6 @@ Namespace ClsWebInventory
                     listDate.Add(New DropDownListDate_Data With {.Text = d.ToString, .Value = d})
                 Next
                 Return listDate
-            End Function
-
-            Private Shared Function LangCulture(langID As Integer) As CultureInfo
-                Dim formatObject As New FormatClass
-                Call New UtilityFunction().FormatParam(formatObject, langID, Nothing)
-                Return formatObject.Culture
             End Function
         End Class
     End Class
