@@ -15,7 +15,7 @@ cat src/schema.sql "$@" | mariadb --default-character-set=utf8mb4 pos
 
 dotnet build src/App.vbproj -nologo -v q
 
-for p in $RUN/*.pid; do [ -f "$p" ] && kill "$(cat "$p")" 2>/dev/null; rm -f "$p"; done
+for p in $RUN/*.pid; do [ -f "$p" ] && kill "$(cat "$p")" 2>/dev/null || true; rm -f "$p"; done
 sleep 1
 MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:$ROOT/src /socket=tcp:127.0.0.1:9000 >$RUN/mono.log 2>&1 &
 echo $! >$RUN/mono.pid
