@@ -134,10 +134,8 @@ Namespace POSInventoryStockCardModule
             For Each row As CompareStock_Report_Data In reportList
                 For i As Integer = 0 To shopList.Count - 1
                     Dim countDate As Date = countDates(i).LastOrDefault
-                    If (isSummaryReport = True And row.MaterialData.MaterialID <> -1 And countDates(i).Contains(row.MaterialData.DocumentDate) = False) Then
-                        countDate = Nothing
-                    ElseIf (isSummaryReport = True And row.MaterialData.MaterialID <> -1) Then
-                        countDate = row.MaterialData.DocumentDate
+                    If (isSummaryReport = True And row.MaterialData.MaterialID <> -1) Then
+                        countDate = If(countDates(i).Contains(row.MaterialData.DocumentDate), row.MaterialData.DocumentDate, Nothing)
                     End If
                     row.CompareStockPerShopList.Add(CompareStock(shopList(i), shopIDList(i), row.MaterialData.MaterialID, countDate, lines, stockCardColumnList, stockCountDocType, decimalDigit))
                 Next
