@@ -382,7 +382,7 @@ Public Class Inventory_Stock
         Dim strOptions As String = ""
         Dim strBuildData As StringBuilder = New StringBuilder
 
-        strBuildData.Append("<table class=""adminlist"" cellspacing""1"">")
+        strBuildData.Append("<table class=""adminlist"" cellspacing=""1"">")
 
         strBuildData.Append("<thead>")
         strBuildData.Append("<tr style=""height:30px;"">")
@@ -393,7 +393,7 @@ Public Class Inventory_Stock
         strBuildData.Append("<th nowrap=""nowrap"" style=""width:15%;"">" & lh3.Text & "</th>")
 
         strBuildData.Append("</tr>")
-        strBuildData.Append("<thead>")
+        strBuildData.Append("</thead>")
         strBuildData.Append("<tbody>")
         strBuildData.Append("</tbody>")
         strBuildData.Append("<tfoot>")
@@ -434,6 +434,7 @@ Public Class Inventory_Stock
             End If
 
         Catch ex As Exception
+            msgResponse.Text = ex.Message
             POSDBSQLFront.POSUtilSQL.InsertErrorDetail(objDB, objCnn, "Compare Stockcard StockCount Error : " & ex.ToString)
         End Try
     End Sub
@@ -566,7 +567,7 @@ Public Class Inventory_Stock
         'Prepare table header
         strBuildData = New System.Text.StringBuilder
 
-        strBuildData.Append("<table class=""adminlist"" cellspacing""1"">")
+        strBuildData.Append("<table class=""adminlist"" cellspacing=""1"">")
         strBuildData.Append("<thead>") 'start THEAD
         strBuildData.Append("<tr style=""height:30px;"">")
         strBuildData.Append("<th colspan=""4""></th>")
@@ -632,7 +633,7 @@ Public Class Inventory_Stock
             End If
         Next
         strBuildData.Append("</tr>")
-        strBuildData.Append("<thead>")
+        strBuildData.Append("</thead>")
         strBuildData.Append("<tbody>")
 
         If (forExportData = True) Then
@@ -832,8 +833,9 @@ Public Class Inventory_Stock
                 context.Response.SuppressContent = True
                 context.Response.End()
 
-            Catch ex As Exception
-
+            Catch ex As Exception When Not TypeOf ex Is Threading.ThreadAbortException
+                msgResponse.Text = ex.Message
+                POSDBSQLFront.POSUtilSQL.InsertErrorDetail(objDB, objCnn, "Export Compare Stockcard StockCount Error : " & ex.ToString)
             End Try
 
         Else
@@ -877,7 +879,7 @@ Public Class Inventory_Stock
     End Sub
 
     Protected Sub btnExportExcel_ServerClick(sender As Object, e As EventArgs) Handles btnExportExcel.ServerClick
-        ExportData(RdoDocs_DdlDay.SelectedValue, RdoDocs_DdlMonth.SelectedValue, RdoDocs_DdlYear.SelectedValue, RdoDues_DdlDay.SelectedValue, RdoDues_DdlMonth.SelectedValue, RdoDues_DdlYear.SelectedValue, 2, chkDisplayShortReport.Checked)
+        ExportData(RdoDocs_DdlDay.SelectedValue, RdoDocs_DdlMonth.SelectedValue, RdoDocs_DdlYear.SelectedValue, RdoDues_DdlDay.SelectedValue, RdoDues_DdlMonth.SelectedValue, RdoDues_DdlYear.SelectedValue, langID, chkDisplayShortReport.Checked)
     End Sub
 
     Private Sub LoadInventoryGroup()
