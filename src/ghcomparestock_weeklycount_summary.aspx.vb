@@ -443,7 +443,7 @@ Public Class Inventory_Stock
                                                      groupOfInvID As String, dateFrom As Date, dateTo As Date, stockStartDate As Date, stockEndDate As Date,
                                                      displayShortReport As Boolean, forExportData As Boolean, contextForExportData As HttpContext)
 
-        Dim destination As Boolean
+        Dim keepResultInSession As Boolean
         Dim lastMaterialID As Integer
         Dim groupIsTextNewLine As Boolean
         Dim mmInvCol As Integer
@@ -451,19 +451,19 @@ Public Class Inventory_Stock
         Dim sum_mmInvCol As Integer
 
         Dim mmInvDate() As DateTime
-        Dim mmInvSQL As String
+        Dim mmInvNames As String
         Dim j As Integer
         Dim k As Integer
 
         Dim pages As Integer
-        Dim totalPages As Integer
-        Dim queryType As Integer = 0
+        Dim totalRecords As Integer
+        Dim currentPage As Integer = 0
         If (Request.Form("ddlDisplay") Is Nothing) Then
-            queryType = 1
+            currentPage = 1
         ElseIf (IsNumeric(Request.Form("ddlDisplay"))) Then
-            queryType = Request.Form("ddlDisplay")
+            currentPage = Request.Form("ddlDisplay")
         ElseIf (IsNumeric(Request.QueryString("ddlDisplay"))) Then
-            queryType = Request.QueryString("ddlDisplay")
+            currentPage = Request.QueryString("ddlDisplay")
         End If
         Dim tmpPages As String = ""
 
@@ -480,11 +480,11 @@ Public Class Inventory_Stock
         Dim toRecordsPerPage As Integer
 
         Dim strBuildData As StringBuilder
-        Dim strSql As String()
+        Dim mmInvCode As String()
         Dim headerMsg As String
         Dim wsDateStr As String
-        Dim imonth As String
-        Dim imDay As String
+        Dim xFile As String
+        Dim PathXML As String
         Dim invIDList As String()
         Dim myGlobalDate As New POSMySQL.GlobalFunctions.MyDateTime
 
@@ -497,9 +497,9 @@ Public Class Inventory_Stock
         Dim showColumnRowSpan As Integer = 0
         DetailUrl = ""
 
-        imonth = "Language02.xml"
-        imDay = Request.PhysicalApplicationPath & "\Resources\" & imonth
-        ListLangData = ListLangInfo(10012, 2, -1, langId, imDay)
+        xFile = "Language02.xml"
+        PathXML = Request.PhysicalApplicationPath & "\Resources\" & xFile
+        ListLangData = ListLangInfo(10012, 2, -1, langId, PathXML)
 
         'Prepare column count
         If (displayShortReport = False) Then
@@ -513,9 +513,9 @@ Public Class Inventory_Stock
         End If
 
         '******Loop for prepare Stock Card Header and Stock Count Header
-        ReDim strSql(-1)
+        ReDim mmInvCode(-1)
         ReDim mmInvDate(-1)
-        mmInvSQL = ""
+        mmInvNames = ""
         If (compareReportList.Count > 0) Then
             oldCompareStockAndSaleData_Per_Material = compareReportList(0)
             For j = 0 To oldCompareStockAndSaleData_Per_Material.CompareStockPerShopList.Count - 1
@@ -523,23 +523,23 @@ Public Class Inventory_Stock
                 ReDim Preserve mmInvDate(mmInvDate.Length)
                 mmInvDate(mmInvDate.Length - 1) = oldCompareStockAndSaleData_Per_Material.CompareStockPerShopList(j).StockCountData.StockCountDate
 
-                ReDim Preserve strSql(strSql.Length)
-                strSql(strSql.Length - 1) = oldCompareStockAndSaleData_Per_Material.CompareStockPerShopList(j).InventoryCode
+                ReDim Preserve mmInvCode(mmInvCode.Length)
+                mmInvCode(mmInvCode.Length - 1) = oldCompareStockAndSaleData_Per_Material.CompareStockPerShopList(j).InventoryCode
 
-                mmInvSQL = mmInvSQL & oldCompareStockAndSaleData_Per_Material.CompareStockPerShopList(j).InventoryName & ", "
+                mmInvNames = mmInvNames & oldCompareStockAndSaleData_Per_Material.CompareStockPerShopList(j).InventoryName & ", "
             Next
         End If
-        If (strSql.Length = 0) Then
-            ReDim strSql(0)
-            strSql(0) = ""
+        If (mmInvCode.Length = 0) Then
+            ReDim mmInvCode(0)
+            mmInvCode(0) = ""
 
             ReDim mmInvDate(0)
             mmInvDate(0) = Nothing
         Else
-            sum_mmInvCol = sum_mmInvCol * strSql.Length
+            sum_mmInvCol = sum_mmInvCol * mmInvCode.Length
         End If
-        If (mmInvSQL <> "") Then
-            mmInvSQL = Mid(mmInvSQL, 1, Len(mmInvSQL) - 2)
+        If (mmInvNames <> "") Then
+            mmInvNames = Mid(mmInvNames, 1, Len(mmInvNames) - 2)
         End If
         '******Loop for prepare Stock Card Header and Stock Count Header
 
@@ -548,7 +548,7 @@ Public Class Inventory_Stock
         Else
             headerMsg = ListLangData(26).Lang
         End If
-        headerMsg = headerMsg & " " & ListLangData(22).Lang & " " & myGlobalDate.FormatDateTime(stockStartDate, "dd MMMM yyyy", langId, objCnn) & " " & ListLangData(23).Lang & " " & myGlobalDate.FormatDateTime(stockEndDate, "dd MMMM yyyy", langId, objCnn) & " " & ListLangData(24).Lang & " " & mmInvSQL
+        headerMsg = headerMsg & " " & ListLangData(22).Lang & " " & myGlobalDate.FormatDateTime(stockStartDate, "dd MMMM yyyy", langId, objCnn) & " " & ListLangData(23).Lang & " " & myGlobalDate.FormatDateTime(stockEndDate, "dd MMMM yyyy", langId, objCnn) & " " & ListLangData(24).Lang & " " & mmInvNames
         ' bold text
         headerMsg = "<b>" & headerMsg & "</b>"
         wsDateStr = ListLangData(25).Lang & " " & Format(Now, "dd/MM/yyyy HH:mm:ss")
@@ -571,15 +571,15 @@ Public Class Inventory_Stock
         strBuildData.Append("<thead>") 'start THEAD
         strBuildData.Append("<tr style=""height:30px;"">")
         strBuildData.Append("<th colspan=""4""></th>")
-        For j = 0 To strSql.Length - 1
-            strBuildData.Append("<th style=""text-align:left;"" colspan=""" & mmInvCol + mmInvColFixed & """>" & strSql(j) & "</th>")
+        For j = 0 To mmInvCode.Length - 1
+            strBuildData.Append("<th style=""text-align:left;"" colspan=""" & mmInvCol + mmInvColFixed & """>" & mmInvCode(j) & "</th>")
         Next
         strBuildData.Append("</tr>")
 
         If (displayShortReport = False) Then
             strBuildData.Append("<tr style=""height:30px;"">")
             strBuildData.Append("<th colspan=""4""></th>")
-            For j = 0 To strSql.Length - 1
+            For j = 0 To mmInvCode.Length - 1
 
                 strBuildData.Append("<th style=""text-align:left;"" colspan=""" & mmInvCol & """>" & lblStockCardHeader.Text & "</th>")
 
@@ -608,7 +608,7 @@ Public Class Inventory_Stock
         strBuildData.Append("<th nowrap=""nowrap"" style=""width:8%;"">" & lh1.Text & "</th>")
         strBuildData.Append("<th nowrap=""nowrap"" style=""width:15%;"">" & lh2.Text & "</th>")
         strBuildData.Append("<th  style=""width:8%;"">" & lh3.Text & "</th>")
-        For j = 0 To strSql.Length - 1
+        For j = 0 To mmInvCode.Length - 1
 
             If (displayShortReport = False) Then
 
@@ -640,16 +640,16 @@ Public Class Inventory_Stock
             WriteDataToContextResponseAndClearStringBuilder(contextForExportData, strBuildData)
         End If
 
-        totalPages = compareReportList.Count
-        pages = CInt(Convert.ToDouble(String.Format("{0:N}", Math.Ceiling(totalPages / recordsPerPages))))
-        If (queryType > pages) Then
-            queryType = pages
+        totalRecords = compareReportList.Count
+        pages = CInt(Convert.ToDouble(String.Format("{0:N}", Math.Ceiling(totalRecords / recordsPerPages))))
+        If (currentPage > pages) Then
+            currentPage = pages
             fromRecordsPerPage = (pages - 1) * Convert.ToInt32(recordsPerPages)
         Else
-            fromRecordsPerPage = (queryType - 1) * Convert.ToInt32(recordsPerPages)
+            fromRecordsPerPage = (currentPage - 1) * Convert.ToInt32(recordsPerPages)
         End If
-        If (queryType = pages) Then
-            toRecordsPerPage = Convert.ToInt32(totalPages) - 1
+        If (currentPage = pages) Then
+            toRecordsPerPage = Convert.ToInt32(totalRecords) - 1
         Else
             toRecordsPerPage = (fromRecordsPerPage + (Convert.ToInt32(recordsPerPages) - 1))
         End If
@@ -756,13 +756,13 @@ Public Class Inventory_Stock
         End If
         invIDList = Split(groupOfInvID, ",")
         If (compareReportList.Count > 1000 And invIDList.Length > 20) Then
-            destination = False
+            keepResultInSession = False
         ElseIf (forExportData = True) Then
-            destination = False
+            keepResultInSession = False
         Else
-            destination = True
+            keepResultInSession = True
         End If
-        If (destination = True) Then
+        If (keepResultInSession = True) Then
             Session("GHCompareStockCardResult") = "<table><tr><td align=""center"">" & ResultSearchText.InnerHtml & "</td></tr>" _
                                                 & "<tr>" _
                                                 & "<td align=""left"">" & lblCreateReportDate.Text & "</td></tr><tr>" _
@@ -790,7 +790,7 @@ Public Class Inventory_Stock
         sessionID = Session.SessionID
 
         Dim i As Integer, selectedInvID As String, temp As String
-        Dim taISO As String
+        Dim fileName As String
         Dim errorInfo As String = ""
         Dim dateFrom As Date, dateTo As Date
         Dim stockStartDate As Date, stockEndDate As Date
@@ -821,13 +821,13 @@ Public Class Inventory_Stock
                                                  dateFrom, dateTo, 0, 0, 0, 0,
                                                  False, sessionID, 2, stockEndDate, stockStartDate, stockCardColumnList, errorInfo)
 
-                taISO = "GHCompareStockCardWeeklyStockCount_" & DateTime.Now.ToString("ddMMyyHHmmss")
+                fileName = "GHCompareStockCardWeeklyStockCount_" & DateTime.Now.ToString("ddMMyyHHmmss")
 
                 Dim context As HttpContext = HttpContext.Current
                 context.Response.ContentType = "text/csv"
                 context.Response.Charset = "utf-8"
                 context.Response.ContentEncoding = System.Text.Encoding.GetEncoding("utf-8")
-                context.Response.AppendHeader("Content-Disposition", "attachment; filename=" & taISO & ".xls")
+                context.Response.AppendHeader("Content-Disposition", "attachment; filename=" & fileName & ".xls")
                 CreateOrExportDataCompareStockReport(stockCardColumnList, compareSTCTReportList, langId, selectedInvID, dateFrom, dateTo, stockStartDate, stockEndDate, displayShortReport, True, context)
                 ' what was written is sent; the page that Mono's host may still render after End is not
                 context.Response.SuppressContent = True
@@ -839,12 +839,12 @@ Public Class Inventory_Stock
             End Try
 
         Else
-            taISO = "GHCompareStockCardWeeklyStockCount_" & DateTime.Now.ToString("ddMMyyHHmmss")
+            fileName = "GHCompareStockCardWeeklyStockCount_" & DateTime.Now.ToString("ddMMyyHHmmss")
             Dim context As HttpContext = HttpContext.Current
             context.Response.ContentType = "text/csv"
             context.Response.Charset = "utf-8"
             context.Response.ContentEncoding = System.Text.Encoding.GetEncoding("utf-8")
-            context.Response.AppendHeader("Content-Disposition", "attachment; filename=" & taISO & ".xls")
+            context.Response.AppendHeader("Content-Disposition", "attachment; filename=" & fileName & ".xls")
             context.Response.Write(errorInfo.ToString)
             context.Response.Flush()
             context.Response.SuppressContent = True
