@@ -641,17 +641,17 @@ Public Class Inventory_Stock
         End If
 
         totalRecords = compareReportList.Count
-        pages = CInt(Convert.ToDouble(String.Format("{0:N}", Math.Ceiling(totalRecords / recordsPerPages))))
+        pages = CInt(Math.Ceiling(totalRecords / recordsPerPages))
         If (currentPage > pages) Then
             currentPage = pages
-            fromRecordsPerPage = (pages - 1) * Convert.ToInt32(recordsPerPages)
+            fromRecordsPerPage = (pages - 1) * recordsPerPages
         Else
-            fromRecordsPerPage = (currentPage - 1) * Convert.ToInt32(recordsPerPages)
+            fromRecordsPerPage = (currentPage - 1) * recordsPerPages
         End If
         If (currentPage = pages) Then
-            toRecordsPerPage = Convert.ToInt32(totalRecords) - 1
+            toRecordsPerPage = totalRecords - 1
         Else
-            toRecordsPerPage = (fromRecordsPerPage + (Convert.ToInt32(recordsPerPages) - 1))
+            toRecordsPerPage = (fromRecordsPerPage + (recordsPerPages - 1))
         End If
 
         'Prepare Data
@@ -704,7 +704,7 @@ Public Class Inventory_Stock
                         strBuildData.Append("<td style=""text-align:center;"">" & k & ".</td>")
                     End If
                     strBuildData.Append("<td style=""text-align:left;"">" & compareStockAndSaleData_Per_Material.MaterialData.MaterialCode & "</td>")
-                    strBuildData.Append("<td style=""text-align:left;"">" & compareStockAndSaleData_Per_Material.MaterialData.MaterialName.ToString.Replace("""", "") & "</td>")
+                    strBuildData.Append("<td style=""text-align:left;"">" & compareStockAndSaleData_Per_Material.MaterialData.MaterialName.Replace("""", "") & "</td>")
                     strBuildData.Append("<td style=""text-align:left;"">" & compareStockAndSaleData_Per_Material.MaterialData.UnitName & "</td>")
 
                     For m = 0 To compareStockAndSaleData_Per_Material.CompareStockPerShopList.Count - 1
@@ -845,7 +845,7 @@ Public Class Inventory_Stock
             context.Response.Charset = "utf-8"
             context.Response.ContentEncoding = System.Text.Encoding.GetEncoding("utf-8")
             context.Response.AppendHeader("Content-Disposition", "attachment; filename=" & fileName & ".xls")
-            context.Response.Write(errorInfo.ToString)
+            context.Response.Write(errorInfo)
             context.Response.Flush()
             context.Response.SuppressContent = True
             context.Response.End()
