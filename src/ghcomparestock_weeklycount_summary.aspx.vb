@@ -219,7 +219,6 @@ Public Class Inventory_Stock
 
     Public Sub SetLanguage()
         Try
-            Dim idx As Integer = 0
             Dim xFile As String = "Language02.xml"
             Dim PathXML As String = Request.PhysicalApplicationPath
             PathXML += "\Resources\"
@@ -377,9 +376,6 @@ Public Class Inventory_Stock
     End Sub
 
     Private Sub PrepareColumns()
-        Dim strCaption As String = ""
-        Dim status As Integer = 0
-        Dim strOptions As String = ""
         Dim strBuildData As StringBuilder = New StringBuilder
 
         strBuildData.Append("<table class=""adminlist"" cellspacing=""1"">")
@@ -465,7 +461,6 @@ Public Class Inventory_Stock
         ElseIf (IsNumeric(Request.QueryString("ddlDisplay"))) Then
             currentPage = Request.QueryString("ddlDisplay")
         End If
-        Dim tmpPages As String = ""
 
         Dim recordsPerPages As Integer = 15000
 
@@ -473,7 +468,6 @@ Public Class Inventory_Stock
         Dim oldCompareStockAndSaleData_Per_Material As CompareStock_Report_Data
 
         Dim stkData As StockCard_Data
-        Dim questionMark As String
         Dim column As StockCardColumn_Data
 
         Dim fromRecordsPerPage As Integer
@@ -493,7 +487,6 @@ Public Class Inventory_Stock
         pages = 0
         toRecordsPerPage = 0
         fromRecordsPerPage = 0
-        questionMark = ""
         Dim showColumnRowSpan As Integer = 0
         DetailUrl = ""
 
@@ -789,7 +782,7 @@ Public Class Inventory_Stock
         Dim stockCardColumnList As New List(Of StockCardColumn_Data)
         sessionID = Session.SessionID
 
-        Dim i As Integer, selectedInvID As String, temp As String
+        Dim i As Integer, selectedInvID As String
         Dim fileName As String
         Dim errorInfo As String = ""
         Dim dateFrom As Date, dateTo As Date
@@ -801,7 +794,6 @@ Public Class Inventory_Stock
         End If
 
         If (errorInfo = "") Then
-            temp = ""
             selectedInvID = ""
             For i = 0 To chkbInventory.Items.Count - 1
                 If chkbInventory.Items(i).Selected Then
@@ -857,9 +849,6 @@ Public Class Inventory_Stock
 
     Protected Sub btnSearch_ServerClick(sender As Object, e As EventArgs) Handles btnSearch.ServerClick
         Dim selInvID As String = ""
-        Dim tmpDateTimeReceived As String = ""
-        Dim customNameDept As String
-        customNameDept = ""
         selInvID = ""
 
         For t As Integer = 0 To chkbInventory.Items.Count - 1
@@ -885,8 +874,6 @@ Public Class Inventory_Stock
     Private Sub LoadInventoryGroup()
         Dim listShop As New List(Of ClsWebInventory.Shop_Data)
         Dim tmpID As String = ""
-        Dim errMsg As String = ""
-        Dim Name As String = ""
 
         listShop = ClsWebInventory.Shops.GetInventoryGroupFromMasterShopForStock(objDB, objCnn, staffRoleID)
         If (listShop.Count = 0) Then
