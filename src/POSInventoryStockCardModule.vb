@@ -169,10 +169,11 @@ Namespace POSInventoryStockCardModule
             Next
             If (countDate = Nothing) Then Return compareData
 
-            Dim diff As Decimal = matLines.Where(Function(l) l.DocumentTypeID = stockCountDocType And l.DocumentDate = countDate).Sum(Function(l) l.Amount) - inStock
+            Dim counted As Decimal = matLines.Where(Function(l) l.DocumentTypeID = stockCountDocType And l.DocumentDate = countDate).Sum(Function(l) l.Amount)
+            Dim diff As Decimal = counted - inStock
             With compareData.StockCountData
                 .Display_StockAmount = inStock.ToString(numFormat)
-                .Display_CountAmount = (inStock + diff).ToString(numFormat)
+                .Display_CountAmount = counted.ToString(numFormat)
                 .Display_DiffAmount = diff.ToString(numFormat)
                 .Display_CompareWithSaleAmountPercent = If(sale = 0, 0D, diff / sale * 100).ToString(numFormat)
                 .Display_CompareWithWasteAndSalePercent = If(waste + sale = 0, 0D, diff / (waste + sale) * 100).ToString(numFormat)
